@@ -71,7 +71,7 @@ Public Class ExamplePlugin
     '-------------------------------------------------------------
     'LCD SYS
 
-    Public Function ComboBoxes_LCDSys() As System.Collections.Hashtable Implements LanveTixPlugin.Interfaces.IPlugin.ComboBoxes_LCDSys
+    Public Function ComboBoxes_LCDSys() As System.Collections.Hashtable
         Dim pluginOptions As New System.Collections.Hashtable
         Return pluginOptions
     End Function
