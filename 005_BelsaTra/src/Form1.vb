@@ -82,7 +82,7 @@ Public Class Form1
 
                 Dim proc As New Process
 
-                proc.StartInfo.WorkingDirectory = args(1)
+                proc.StartInfo.WorkingDirectory = args(1).Replace("\", IO.Path.DirectorySeparatorChar)
                 proc.StartInfo.UseShellExecute = False
                 proc.StartInfo.CreateNoWindow = True
                 proc.StartInfo.FileName = args(1) & "install-driver.bat"
@@ -166,14 +166,14 @@ Public Class Form1
 
             DriverUncompressFolder = "\LCDSysInfo\Driver\AutoInstall\"
             Try
-                DownloadFile("http://downloads.vendor.example/UserFiles/Driver_Install_1.0.zip", Application.StartupPath() & "/driver.zip")
+                DownloadFile(GetSetting(GLOBAL_RegApp, "General", "DownloadServer", "http://downloads.vendor.example") & "/UserFiles/Driver_Install_1.0.zip", Application.StartupPath() & "/driver.zip")
             Catch ex As Exception
                 MsgBox("Exception: " & ex.ToString())
             End Try
         ElseIf (device = "3.5") Then
             DriverUncompressFolder = "\LCDSysInfo2\Driver\AutoInstall\"
             Try
-                DownloadFile("http://downloads.vendor.example/UserFiles/Driver_Install_2.0.zip", Application.StartupPath() & "/driver.zip")
+                DownloadFile(GetSetting(GLOBAL_RegApp, "General", "DownloadServer", "http://downloads.vendor.example") & "/UserFiles/Driver_Install_2.0.zip", Application.StartupPath() & "/driver.zip")
             Catch ex As Exception
                 MsgBox("Exception: " & ex.ToString())
             End Try
