@@ -160,12 +160,12 @@ Public Class Form1
         End If
 
 
-        Dim updateserver As String = "http://updates.example/updater/updater.php"
+        Dim updateserver As String = GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/updater/updater.php"
 
         If beta = "" Then
-            updateserver = "http://updates.example/updater/updater.php"
+            updateserver = GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/updater/updater.php"
         Else
-            updateserver = "http://updates.example/updater/updater.php?beta=" & beta
+            updateserver = GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/updater/updater.php?beta=" & beta
         End If
 
         Try
@@ -247,17 +247,17 @@ Public Class Form1
 
                 If Result = DialogResult.Yes Then
                     If beta = True Then
-                        DownloadFile("http://updates.example/UserFiles/LanveTix/Debug/" & fields(1), Application.StartupPath + "/update.zip")
+                        DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/UserFiles/LanveTix/Debug/" & fields(1), Application.StartupPath + "/update.zip")
                     Else
-                        DownloadFile("http://updates.example/UserFiles/LanveTix/" & fields(1), Application.StartupPath + "/update.zip")
+                        DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/UserFiles/LanveTix/" & fields(1), Application.StartupPath + "/update.zip")
                     End If
                 End If
 
             Else
                 If beta = True Then
-                    DownloadFile("http://updates.example/UserFiles/LanveTix/Debug/" & fields(1), Application.StartupPath + "/update.zip")
+                    DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/UserFiles/LanveTix/Debug/" & fields(1), Application.StartupPath + "/update.zip")
                 Else
-                    DownloadFile("http://updates.example/UserFiles/LanveTix/" & fields(1), Application.StartupPath + "/update.zip")
+                    DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/UserFiles/LanveTix/" & fields(1), Application.StartupPath + "/update.zip")
                 End If
 
             End If
@@ -273,7 +273,7 @@ Public Class Form1
 
     Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
 
-        WebBrowser1.Navigate("http://updates.example/updater/updater.php")
+        WebBrowser1.Navigate(GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/updater/updater.php")
 
     End Sub
 End Class

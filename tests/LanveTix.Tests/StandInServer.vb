@@ -2,7 +2,7 @@ Imports System.Net
 
 ''' <summary>
 ''' A static web server on 127.0.0.1 serving files from memory, as the stand-in servers do, with the
-''' program's server setting (rtss_window/General) pointed at it until disposed.
+''' program's server setting pointed at it until disposed.
 ''' </summary>
 Public Class StandInServer
     Implements IDisposable
@@ -11,8 +11,7 @@ Public Class StandInServer
     Public Requests As New List(Of String)
     Public ReadOnly Url As String
     Private ReadOnly listener As New HttpListener
-    Private ReadOnly setting As String
-    Private ReadOnly previous As String
+    Private ReadOnly serverSetting As Setting
 
     Public Sub New(ByVal setting As String)
         Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
@@ -22,9 +21,7 @@ Public Class StandInServer
         listener.Prefixes.Add(Url & "/")
         listener.Start()
         listener.BeginGetContext(AddressOf Serve, Nothing)
-        Me.setting = setting
-        previous = GetSetting("rtss_window", "General", setting, "")
-        SaveSetting("rtss_window", "General", setting, Url)
+        serverSetting = New Setting(setting, Url)
     End Sub
 
     Private Sub Serve(ByVal result As IAsyncResult)
@@ -49,7 +46,26 @@ Public Class StandInServer
 
     Public Sub Dispose() Implements IDisposable.Dispose
         listener.Close()
-        If previous = "" Then DeleteSetting("rtss_window", "General", setting) Else SaveSetting("rtss_window", "General", setting, previous)
+        serverSetting.Dispose()
+    End Sub
+
+End Class
+
+''' <summary>One of the programs' settings (rtss_window/General), set until disposed.</summary>
+Public Class Setting
+    Implements IDisposable
+
+    Private ReadOnly name As String
+    Private ReadOnly previous As String
+
+    Public Sub New(ByVal name As String, ByVal value As String)
+        Me.name = name
+        previous = GetSetting("rtss_window", "General", name, "")
+        SaveSetting("rtss_window", "General", name, value)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If previous = "" Then DeleteSetting("rtss_window", "General", name) Else SaveSetting("rtss_window", "General", name, previous)
     End Sub
 
 End Class
