@@ -89,6 +89,7 @@ Public Class Form1
                 proc.StartInfo.RedirectStandardError = True
                 proc.StartInfo.RedirectStandardOutput = True
                 proc.EnableRaisingEvents = True
+                proc.SynchronizingObject = Me
                 Application.DoEvents()
 
                 AddHandler proc.ErrorDataReceived, AddressOf proc_OutputDataReceived

@@ -16,10 +16,8 @@ Module Program
         Say("DRIVER INSTALLATION FINISHED")
     End Sub
 
-    ' Each step takes a moment, as a real install does.
     Sub Say(ByVal line As String)
         Console.WriteLine(line)
-        Threading.Thread.Sleep(100)
     End Sub
 
 End Module

@@ -19,6 +19,8 @@ Public Class Ui
 
     Public Sub New(ByVal answer As Action(Of Form))
         Me.answer = answer
+        ' As under a debugger: a program that touches its controls from another thread fails.
+        Control.CheckForIllegalCrossThreadCalls = True
         Timer.Start()
     End Sub
 
@@ -69,13 +71,9 @@ Public Class Ui
         End If
     End Sub
 
-    ''' <summary>The program's log; "" while another thread of the program is writing it.</summary>
+    ''' <summary>The program's log.</summary>
     Public Shared Function Log(ByVal form As Form) As String
-        Try
-            Return form.Controls("debugtext").Text
-        Catch ex As NullReferenceException
-            Return ""
-        End Try
+        Return form.Controls("debugtext").Text
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
