@@ -52,6 +52,7 @@ Public Class Form1
         System.ComponentModel.AsyncCompletedEventArgs)
 
         Try
+            If e.Error IsNot Nothing Then Throw e.Error
 
             ProgressBar2.Value = ProgressBar2.Maximum
 
@@ -129,7 +130,7 @@ Public Class Form1
             AddHandler _WebClient.DownloadFileCompleted, AddressOf _DownloadFileCompleted
             _WebClient.DownloadFileAsync(New Uri(_URL), _SaveAs)
         Catch ex As Exception
-            MsgBox("Exception caught in process: {0}", ex.ToString())
+            MsgBox("Exception caught in process: " & ex.ToString())
         End Try
     End Sub
 
@@ -167,14 +168,14 @@ Public Class Form1
 
             DriverUncompressFolder = "\LCDSysInfo\Driver\AutoInstall\"
             Try
-                DownloadFile(GetSetting(GLOBAL_RegApp, "General", "DownloadServer", "http://downloads.vendor.example") & "/UserFiles/Driver_Install_1.0.zip", Application.StartupPath() & "/driver.zip")
+                DownloadFile(GetSetting(GLOBAL_RegApp, "General", "DownloadServer", "https://downloads.vendor.example") & "/UserFiles/Driver_Install_1.0.zip", Application.StartupPath() & "/driver.zip")
             Catch ex As Exception
                 MsgBox("Exception: " & ex.ToString())
             End Try
         ElseIf (device = "3.5") Then
             DriverUncompressFolder = "\LCDSysInfo2\Driver\AutoInstall\"
             Try
-                DownloadFile(GetSetting(GLOBAL_RegApp, "General", "DownloadServer", "http://downloads.vendor.example") & "/UserFiles/Driver_Install_2.0.zip", Application.StartupPath() & "/driver.zip")
+                DownloadFile(GetSetting(GLOBAL_RegApp, "General", "DownloadServer", "https://downloads.vendor.example") & "/UserFiles/Driver_Install_2.0.zip", Application.StartupPath() & "/driver.zip")
             Catch ex As Exception
                 MsgBox("Exception: " & ex.ToString())
             End Try

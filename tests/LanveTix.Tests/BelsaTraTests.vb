@@ -70,6 +70,18 @@ Public Class BelsaTraTests
     End Sub
 
     <Fact>
+    Public Sub AFailedDownloadIsLoggedAndShownAndNothingIsInstalled()
+        Using server As New StandInServer("DownloadServer"), ui As New Ui(Sub(form) Ui.Click(form, "OK"))
+            Dim form = Start("2.8")
+            ui.PumpUntil(Function() ui.Shown.Count > 0)
+            Assert.StartsWith("Exception: System.Net.WebException", ui.Shown.Single())
+            Assert.Contains("EXCEPTION: System.Net.WebException", Ui.Log(form))
+            Assert.False(Directory.Exists(Path.Combine(Application.StartupPath, "LCDSysInfo")))
+            form.Close()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ClosingTheDeviceDialogChoosesNeitherDevice()
         Using ui As New Ui(Sub(form) form.Close())
             Assert.Equal(DialogResult.Cancel, New selectDevice().ShowDialog())
