@@ -17,6 +17,7 @@ Public Class Form1
 
     Private Sub _DownloadFileCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
         Try
+            If e.Error IsNot Nothing Then Throw e.Error
             ProgressBar2.Value = ProgressBar2.Maximum
 
             Try
@@ -28,12 +29,12 @@ Public Class Form1
 
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
 
 
             Dim args(2) As String
-            args(0) = "update.zip"
+            args(0) = Application.StartupPath + "/update.zip"
             args(1) = Application.StartupPath
             Label3.Text = "Install Progress: " + Application.StartupPath
 
@@ -83,13 +84,13 @@ Public Class Form1
                         Continue For
                     End If
 
-                    If IO.File.Exists(e0.FileName & ".tmp") Then 
-                        File.Delete(e0.FileName & ".tmp")
+                    If IO.File.Exists(args(1) & "\" & e0.FileName & ".tmp") Then 
+                        File.Delete(args(1) & "\" & e0.FileName & ".tmp")
                         DebugLog("Left over .TMP deleted")
                     End If
 
-                    If IO.File.Exists(e0.FileName & ".PendingOverwrite") Then
-                        File.Delete(e0.FileName & ".PendingOverwrite")
+                    If IO.File.Exists(args(1) & "\" & e0.FileName & ".PendingOverwrite") Then
+                        File.Delete(args(1) & "\" & e0.FileName & ".PendingOverwrite")
                         DebugLog("Left over .PendingOverwrite deleted")
                     End If
 
@@ -108,9 +109,9 @@ Public Class Form1
                 If Result = DialogResult.Yes Then
                     Dim prs As New Process()
 
-                    ' You will probably want to fully qualify the path in the Filename
+                    ' The path in the Filename is fully qualified, whatever the working folder
                     prs.StartInfo.WorkingDirectory = Application.StartupPath
-                    prs.StartInfo.FileName = "LanveTix.exe"
+                    prs.StartInfo.FileName = Application.StartupPath + "/LanveTix.exe"
                     prs.Start()
                     Me.Close()
                 End If
@@ -160,12 +161,12 @@ Public Class Form1
         End If
 
 
-        Dim updateserver As String = GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/updater/updater.php"
+        Dim updateserver As String = GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/updater/updater.php"
 
         If beta = "" Then
-            updateserver = GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/updater/updater.php"
+            updateserver = GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/updater/updater.php"
         Else
-            updateserver = GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/updater/updater.php?beta=" & beta
+            updateserver = GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/updater/updater.php?beta=" & beta
         End If
 
         Try
@@ -207,10 +208,10 @@ Public Class Form1
 
             Me.ProgressBar2.Maximum = 100
 
-            Dim split = fields(2).Split(".")
+            Dim split = Array.ConvertAll(fields(2).Split("."), Function(part) Val(part))
 
 
-            Dim current = CURRENT_VERSION.split(".")
+            Dim current = Array.ConvertAll(CStr(CURRENT_VERSION).Split("."), Function(part) Val(part))
 
             Dim needupdate As String = "NO"
 
@@ -247,17 +248,17 @@ Public Class Form1
 
                 If Result = DialogResult.Yes Then
                     If beta = True Then
-                        DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/UserFiles/LanveTix/Debug/" & fields(1), Application.StartupPath + "/update.zip")
+                        DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/UserFiles/LanveTix/Debug/" & fields(1), Application.StartupPath + "/update.zip")
                     Else
-                        DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/UserFiles/LanveTix/" & fields(1), Application.StartupPath + "/update.zip")
+                        DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/UserFiles/LanveTix/" & fields(1), Application.StartupPath + "/update.zip")
                     End If
                 End If
 
             Else
                 If beta = True Then
-                    DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/UserFiles/LanveTix/Debug/" & fields(1), Application.StartupPath + "/update.zip")
+                    DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/UserFiles/LanveTix/Debug/" & fields(1), Application.StartupPath + "/update.zip")
                 Else
-                    DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/UserFiles/LanveTix/" & fields(1), Application.StartupPath + "/update.zip")
+                    DownloadFile(GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/UserFiles/LanveTix/" & fields(1), Application.StartupPath + "/update.zip")
                 End If
 
             End If
@@ -273,7 +274,7 @@ Public Class Form1
 
     Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
 
-        WebBrowser1.Navigate(GetSetting("rtss_window", "General", "UpdateServer", "http://updates.example") & "/updater/updater.php")
+        WebBrowser1.Navigate(GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/updater/updater.php")
 
     End Sub
 End Class

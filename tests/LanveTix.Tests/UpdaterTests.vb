@@ -87,6 +87,7 @@ Public Class UpdaterTests
     <InlineData("1.2.0", "1.2.0.1", "abc", "is older than 1.2.0.1 - Update required")>
     <InlineData("1.2.0.1", "1.2.0.2", "abc", "is older than 1.2.0.2 - Update required")>
     <InlineData("1.2.0", "1.2.0.1", "", "is the same as 1.2.0.1 - No need to update")>
+    <InlineData("1.9.0", "1.10.0", "", "is older than 1.10.0 - Update required")>
     Public Sub U3_VerdictOnTheVersions(ByVal installed As String, ByVal latest As String, ByVal betaCode As String, ByVal verdict As String)
         Using version As New Setting("Version", installed), server As New StandInServer("UpdateServer"), ui As New Ui(Sub(form) Ui.Click(form, "No"))
             Dim form = Start(server, "[ok,LanveTix_1.2.0.zip," & latest & ",x]", If(betaCode = "", {}, {betaCode}))
@@ -112,6 +113,17 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
+    Public Sub U4_AFailedDownloadIsShownAndLeavesLCDSysInfoAsItWas()
+        Using version As New Setting("Version", "1.2.0"), server As New StandInServer("UpdateServer"), ui As New Ui(Sub(form) Ui.Click(form, "OK"))
+            Dim form = Start(server, "[ok,LanveTix_1.3.0.zip,1.3.0,x]")
+            ui.PumpUntil(Function() ui.Shown.Count > 0)
+            Assert.StartsWith("Exception: System.Net.WebException", ui.Shown.Single())
+            Assert.Equal("old", File.ReadAllText(Path.Combine(Here, "LCDSysInfo/old.txt")))
+            form.Close()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub U5_InstallBacksUpReplacesAndStartsLanveTix()
         Using version As New Setting("Version", "1.0.0"), server As New StandInServer("UpdateServer"), ui As New Ui(Sub(form) Ui.Click(form, "Yes"))
             Dim form = Start(server, "[ok,LanveTix_1.2.0.zip,1.2.0,x]")
@@ -120,6 +132,8 @@ Public Class UpdaterTests
             File.WriteAllText(Path.Combine(Here, "LanveTix.exe.tmp"), "")
             File.WriteAllText(Path.Combine(Here, "LanveTix.exe.PendingOverwrite"), "")
             Dim updaterSize = New FileInfo(Path.Combine(Here, "LanveTix_Updater.exe")).Length
+            ' Started from another working folder: the Updater works on its own folder all the same.
+            Environment.CurrentDirectory = Path.GetTempPath()
             ui.PumpUntil(Function() form.IsDisposed)
             Using backup = Ionic.Zip.ZipFile.Read(Path.Combine(Here, "BackupUpdates/version_1.0.0_1.zip"))
                 Assert.Equal({"old.txt"}, backup.EntryFileNames.ToArray())
