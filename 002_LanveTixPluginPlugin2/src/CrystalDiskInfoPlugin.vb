@@ -71,6 +71,8 @@ Public Class CrystalDiskInfoPlugin
                     Dim diskName = CM_Registry.GetValue("Disk" & CStr(i))
                     ' Disks are keyed by the Integer index, the same type grabdata uses with
                     ' ContainsKey. Keying by string would make every lookup miss.
+                    ' Close the key that an earlier listing opened for this disk.
+                    If CM_DisksAvailable.ContainsKey(i) AndAlso CM_DisksAvailable(i)("reg") IsNot Nothing Then CM_DisksAvailable(i)("reg").Close()
                     CM_DisksAvailable(i) = New System.Collections.Hashtable
                     CM_DisksAvailable(i)("diskName") = diskName
                     ' The disk subkey is the root path with the disk name appended, so the root
