@@ -44,22 +44,22 @@ Public Class PluginClass
     ''' each option to its choice list.
     ''' </summary>
     Public Function ComboBoxes() As Hashtable Implements IPlugin.ComboBoxes
-        Dim c As New Hashtable
-        Dim d As Hashtable
+        Dim comboOptions As New Hashtable
+        Dim directionOptions As Hashtable
 
-        Dim combo_options As New Hashtable
-        combo_options.Add("celsius", "Celsius Unit")
-        combo_options.Add("fahrenheit", "Fahrenheit Unit")
-        c.Add(pluginId & "unit", combo_options)
+        Dim unitOptions As New Hashtable
+        unitOptions.Add("celsius", "Celsius Unit")
+        unitOptions.Add("fahrenheit", "Fahrenheit Unit")
+        comboOptions.Add(pluginId & "unit", unitOptions)
 
-        d = New Hashtable
-        d.Add("left", "To the Left")
-        d.Add("right", "To the Right")
-        d.Add("top", "To the Top")
-        d.Add("bottom", "To the Bottom")
-        c.Add(pluginId & "lineDirection", d)
+        directionOptions = New Hashtable
+        directionOptions.Add("left", "To the Left")
+        directionOptions.Add("right", "To the Right")
+        directionOptions.Add("top", "To the Top")
+        directionOptions.Add("bottom", "To the Bottom")
+        comboOptions.Add(pluginId & "lineDirection", directionOptions)
 
-        Return c
+        Return comboOptions
 
     End Function
 
@@ -210,9 +210,9 @@ Public Class PluginClass
         Dim pluginOptionsPluginPart As Hashtable = pluginOptions(pluginName)
 
         If sensor_name = pluginId & "line" Then
-            Dim l_xpos As New ArrayList
+            Dim linePoints As New ArrayList
             'Draw the line from the origin
-            l_xpos.Add(Helper.lcd2_addLine(elementData("x"), elementData("y"), pluginOptionsPluginPart("lineColor")))
+            linePoints.Add(Helper.lcd2_addLine(elementData("x"), elementData("y"), pluginOptionsPluginPart("lineColor")))
             'draw the line to the destination, based on the direction, with the defined width
             Dim dest_x As Integer = elementData("x")
             Dim dest_y As Integer = elementData("y")
@@ -241,9 +241,9 @@ Public Class PluginClass
             If dest_y < 0 Then
                 dest_y = 0
             End If
-            l_xpos.Add(Helper.lcd2_addLine(dest_x, dest_y, pluginOptionsPluginPart("lineColor")))
+            linePoints.Add(Helper.lcd2_addLine(dest_x, dest_y, pluginOptionsPluginPart("lineColor")))
             objHost.DebugMessage("DemoPlugin - Drawing line from " & elementData("x") & ";" & elementData("y") & " to " & dest_x & ";" & dest_y & " -- elementW: " & elementData("width") & " --elementH: " & elementData("height") & " and color: " & pluginOptionsPluginPart("lineColor") & " and direction: " & elementData("lineDirection"))
-            objHost.LCDSys2_Draw_Lines(l_xpos, True, -1)
+            objHost.LCDSys2_Draw_Lines(linePoints, True, -1)
         ElseIf sensor_name = pluginId & "square" Then
             ' The corners are (x,y) and (x+width, y+height), with no clamping. For example, x=10
             ' and width=50 end at 70.
