@@ -62,12 +62,12 @@ Public Class CrystalDiskInfoPlugin
                 CM_Registry = Registry.CurrentUser.OpenSubKey(pluginOptions.Item("regkey"))
             End If
 
-            Dim diskUsers = CM_Registry.GetValue("DiskCount")
+            Dim diskCount = CM_Registry.GetValue("DiskCount")
             Dim i = 0
 
             Dim keyList = New Generic.Dictionary(Of String, String)
-            If diskUsers > 0 Then
-                For i = 0 To diskUsers - 1
+            If diskCount > 0 Then
+                For i = 0 To diskCount - 1
                     Dim diskName = CM_Registry.GetValue("Disk" & CStr(i))
                     ' Disks are keyed by the Integer index, the same type grabdata uses with
                     ' ContainsKey. Keying by string would make every lookup miss.
@@ -135,19 +135,17 @@ Public Class CrystalDiskInfoPlugin
     End Function
 
     Public Function grabdata()
-        ' The plugin name passed here must match PluginName, or the host finds no options and the
-        ' "regkey" lookup fails.
-        Dim keyname = objHost.AccessHost("plugin_options", "CrystalMark DiskInfo", "regkey", "")
+        Dim keyname = objHost.AccessHost("plugin_options", PluginName, "regkey", "")
         ' The root key is opened once and then reused, so a later change to "regkey" has no effect
         ' until the plugin is reloaded.
         If CM_Registry Is Nothing Then
             CM_Registry = Registry.CurrentUser.OpenSubKey(keyname("regkey"))
         End If
-        Dim diskUsers As Integer = CM_Registry.GetValue("DiskCount")
+        Dim diskCount As Integer = CM_Registry.GetValue("DiskCount")
         Dim i = 0
 
-        If diskUsers > 0 Then
-            For i = 0 To diskUsers - 1
+        If diskCount > 0 Then
+            For i = 0 To diskCount - 1
                 ' Only disks recorded by AvailableSensors are read. A disk count that has grown
                 ' since then is skipped until the sensors are listed again.
                 If CM_DisksAvailable.ContainsKey(i) Then
@@ -186,8 +184,8 @@ Public Class CrystalDiskInfoPlugin
 
         Dim ans As Integer
         ans = CInt(r) << 11
-        ans = ans + Int(g << 5)
-        ans = ans + Int(b)
+        ans = ans + (CInt(g) << 5)
+        ans = ans + CInt(b)
         Return (ans)
     End Function
 
