@@ -178,17 +178,17 @@ Public Class PluginClass
         ' show different names between celsius or fahrenheit mode
         Dim unit As String = pluginOptions("unit")
         '
-        Dim message As New Dictionary(Of String, String)
+        Dim sensors As New Dictionary(Of String, String)
         '
         ' Here we add the element names to the software. 
         '
-        message.Add(pluginId & "temp", "Temperature (in " & unit & ")")
+        sensors.Add(pluginId & "temp", "Temperature (in " & unit & ")")
         ' These keys must match the names checked in SensorHasCustomDraw, SetDefaultOptions and
         ' InternalGatherSensorsValues. The label uses the raw option value, so "celsius" gives
         ' "Temperature (in celsius)".
-        message.Add(pluginId & "usage", "Usage")
+        sensors.Add(pluginId & "usage", "Usage")
         '
-        Return message
+        Return sensors
     End Function
 
     ' LCDSys2_AvailableSensors(pluginOptions) method is used by
