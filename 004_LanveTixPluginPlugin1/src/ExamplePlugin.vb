@@ -166,8 +166,8 @@ Public Class ExamplePlugin
         Dim pingValue As Object = objHost.AccessHost("retrieve", "GLOBAL_CachedValues", "[ping]", "")
         If pingValue IsNot Nothing Then objHost.DebugMessage("Our plugin has access to the Latest-Latency report without grabing all the sensors, which is: " & pingValue)
 
-        Dim tempVar As Integer
-        tempVar = objHost.AccessHost("retrieve", "LCDSys_Cache", "this_is_my_personal_variable", "")
+        Dim personalVariable As Integer
+        personalVariable = objHost.AccessHost("retrieve", "LCDSys_Cache", "this_is_my_personal_variable", "")
 
         Dim cacheMax As Integer
         cacheMax = objHost.AccessHost("retrieve", "LCDSys_Vars", "Settings_Cache_Max", "")
@@ -178,7 +178,7 @@ Public Class ExamplePlugin
         cacheReset = cacheMax - cacheRuns
 
         ' From the second call on this shows 123, set just below, until the cache is reset.
-        objHost.DebugMessage("My personal variable is " & tempVar & " and will get reset in " & cacheReset & " runs")
+        objHost.DebugMessage("My personal variable is " & personalVariable & " and will get reset in " & cacheReset & " runs")
 
         ' You can set a new value to it everytime it runs this plugin with the code below 
         objHost.AccessHost("set", "LCDSys_Cache", "this_is_my_personal_variable", 123)
@@ -276,8 +276,8 @@ Public Class ExamplePlugin
         ' 36): 19<<11 = 38912, 5<<5 = 160, plus 4 gives 39076. (255, 255, 255) gives the maximum,
         ' 65535.
         colorcompress = (CInt(sr) << 11)
-        colorcompress += Int(Math.Round(sg) << 5)
-        colorcompress += Int(sb)
+        colorcompress += (CInt(sg) << 5)
+        colorcompress += CInt(sb)
         Return colorcompress
     End Function
 
