@@ -65,10 +65,10 @@ Public Class Form1
 
             Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(args(0))
                 ProgressBar1.Maximum = zip.Entries.Count + 50
-                Dim e_ As Ionic.Zip.ZipEntry
-                For Each e_ In zip
-                    DebugLog("Unzipping " & e_.FileName & " to " & args(1))
-                    e_.Extract(args(1), Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
+                Dim entry As Ionic.Zip.ZipEntry
+                For Each entry In zip
+                    DebugLog("Unzipping " & entry.FileName & " to " & args(1))
+                    entry.Extract(args(1), Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
                     ProgressBar1.Value = ProgressBar1.Value + 1
                     Thread.Sleep(20)
                 Next
@@ -78,7 +78,7 @@ Public Class Form1
                 DebugLog("Starting install process in " & args(1))
 
 
-                Dim msgret = MessageBox.Show("Installation of the driver will begin and you will see the process in the log. If everything works, you will be prompted to accept the driver installation. If this does not happen, you will need to install the driver manually per our guide in http://www.vendor.example/content/faq and you should provide us with the log in this installer to investigate this issue.", "Installation will begin", MessageBoxButtons.OK)
+                MessageBox.Show("Installation of the driver will begin and you will see the process in the log. If everything works, you will be prompted to accept the driver installation. If this does not happen, you will need to install the driver manually per our guide in http://www.vendor.example/content/faq and you should provide us with the log in this installer to investigate this issue.", "Installation will begin", MessageBoxButtons.OK)
 
 
                 Dim proc As New Process
