@@ -57,8 +57,6 @@ Public Class Form1
 
                 zip.AddDirectory(Application.StartupPath + "\LCDSysInfo")
 
-                Dim numEntries As Integer = zip.EntryFileNames.Count
-
                 zip.Save(Application.StartupPath & "\BackupUpdates\version_" & CURRENT_VERSION & "_" & (backupVersion) & ".zip")
 
             End Using
@@ -77,26 +75,26 @@ Public Class Form1
             Using zip As ZipFile = ZipFile.Read(args(0))
                 ProgressBar1.Maximum = zip.Entries.Count
 
-                Dim e0 As ZipEntry
+                Dim entry As ZipEntry
 
-                For Each e0 In zip
-                    If e0.FileName.IndexOf("LanveTix_Updater.exe") > -1 Or e0.FileName.IndexOf("Ionic.Zip.dll") > -1 Then
+                For Each entry In zip
+                    If entry.FileName.IndexOf("LanveTix_Updater.exe") > -1 Or entry.FileName.IndexOf("Ionic.Zip.dll") > -1 Then
                         Continue For
                     End If
 
-                    If IO.File.Exists(args(1) & "\" & e0.FileName & ".tmp") Then 
-                        File.Delete(args(1) & "\" & e0.FileName & ".tmp")
+                    If IO.File.Exists(args(1) & "\" & entry.FileName & ".tmp") Then 
+                        File.Delete(args(1) & "\" & entry.FileName & ".tmp")
                         DebugLog("Left over .TMP deleted")
                     End If
 
-                    If IO.File.Exists(args(1) & "\" & e0.FileName & ".PendingOverwrite") Then
-                        File.Delete(args(1) & "\" & e0.FileName & ".PendingOverwrite")
+                    If IO.File.Exists(args(1) & "\" & entry.FileName & ".PendingOverwrite") Then
+                        File.Delete(args(1) & "\" & entry.FileName & ".PendingOverwrite")
                         DebugLog("Left over .PendingOverwrite deleted")
                     End If
 
 
-                    DebugLog("Unzipping " & e0.FileName & " to " & args(1))
-                    e0.Extract(args(1), ExtractExistingFileAction.OverwriteSilently)
+                    DebugLog("Unzipping " & entry.FileName & " to " & args(1))
+                    entry.Extract(args(1), ExtractExistingFileAction.OverwriteSilently)
                     ProgressBar1.Value = ProgressBar1.Value + 1
                     System.Threading.Thread.Sleep(20)
 
@@ -153,26 +151,24 @@ Public Class Form1
 
         Dim args As System.Collections.ObjectModel.ReadOnlyCollection(Of String) = My.Application.CommandLineArgs
 
-        Dim beta As String = ""
+        Dim betaCode As String = ""
 
         If args.Count = 1 Then
-            beta = args(0)
+            betaCode = args(0)
             Me.beta = True
         End If
 
 
         Dim updateserver As String = GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/updater/updater.php"
 
-        If beta = "" Then
+        If betaCode = "" Then
             updateserver = GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/updater/updater.php"
         Else
-            updateserver = GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/updater/updater.php?beta=" & beta
+            updateserver = GetSetting("rtss_window", "General", "UpdateServer", "https://updates.example") & "/updater/updater.php?beta=" & betaCode
         End If
 
         Try
-            Dim lastversion As String = "rtss_window"
-
-            CURRENT_VERSION = GetSetting(lastversion, "General", "Version", "0.0.0")
+            CURRENT_VERSION = GetSetting("rtss_window", "General", "Version", "0.0.0")
 
             DebugLog("Current LanveTix version detected as " & CURRENT_VERSION)
 
@@ -194,9 +190,9 @@ Public Class Form1
 
 
     Private Sub WebBrowser1_DocumentCompleted(sender As Object, e As WebBrowserDocumentCompletedEventArgs) Handles WebBrowser1.DocumentCompleted
-        Dim newestVersion As String = WebBrowser1.DocumentText
+        Dim reply As String = WebBrowser1.DocumentText
 
-        Dim fields As String() = newestVersion.Split(",")
+        Dim fields As String() = reply.Split(",")
 
         If fields.Length = 4 Then
             If fields(0) = "[fail" Then
@@ -208,7 +204,7 @@ Public Class Form1
 
             Me.ProgressBar2.Maximum = 100
 
-            Dim split = Array.ConvertAll(fields(2).Split("."), Function(part) Val(part))
+            Dim newest = Array.ConvertAll(fields(2).Split("."), Function(part) Val(part))
 
 
             Dim current = Array.ConvertAll(CStr(CURRENT_VERSION).Split("."), Function(part) Val(part))
@@ -216,17 +212,17 @@ Public Class Form1
             Dim needupdate As String = "NO"
 
             Try
-                If split(0) > current(0) Then
+                If newest(0) > current(0) Then
                     needupdate = "NEW"
-                ElseIf split(0) = current(0) And split(1) > current(1) Then
+                ElseIf newest(0) = current(0) And newest(1) > current(1) Then
                     needupdate = "NEW"
-                ElseIf split(0) = current(0) And split(1) = current(1) And split(2) > current(2) Then
+                ElseIf newest(0) = current(0) And newest(1) = current(1) And newest(2) > current(2) Then
                     needupdate = "NEW"
-                ElseIf beta = True And split(0) = current(0) And split(1) = current(1) And split(2) = current(2) And split.length = 4 And current.length = 4 AndAlso split(3) > current(3) Then
+                ElseIf beta = True And newest(0) = current(0) And newest(1) = current(1) And newest(2) = current(2) And newest.length = 4 And current.length = 4 AndAlso newest(3) > current(3) Then
                     needupdate = "NEW"
-                ElseIf beta = True And split(0) = current(0) And split(1) = current(1) And split(2) = current(2) And split.length = 4 And current.length = 3 Then
+                ElseIf beta = True And newest(0) = current(0) And newest(1) = current(1) And newest(2) = current(2) And newest.length = 4 And current.length = 3 Then
                     needupdate = "NEW"
-                ElseIf split(0) = current(0) And split(1) = current(1) And split(2) = current(2) Then
+                ElseIf newest(0) = current(0) And newest(1) = current(1) And newest(2) = current(2) Then
                     needupdate = "SAME"
                 End If
 
